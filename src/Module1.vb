@@ -101,11 +101,7 @@ Module Module1
     ''' </summary>
     Public Sub AgilentScopeReadWfm(ByVal pScope As Agilent546XX, _
                               ByVal measSource As String)
-        Dim measurement As Object
-
-
         'Add lines from program begin to here for a working example
-        measurement = pScope.Measurements.Item(measSource)
         Dim preambleData As Double
         Dim dataArray As Double()
         Dim xIncrementUnused As Double
