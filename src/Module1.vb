@@ -102,7 +102,7 @@ Module Module1
     Public Sub AgilentScopeReadWfm(ByVal pScope As Agilent546XX, _
                               ByVal measSource As String)
         'Add lines from program begin to here for a working example
-        Dim preambleData As Double
+        Dim xOrigin As Double
         Dim dataArray As Double()
         Dim xIncrementUnused As Double
 
@@ -111,7 +111,7 @@ Module Module1
             Console.WriteLine("Measuring Waveform...  ")
             ' ReadWaveform fills dataArray and the other two arguments by reference.
             .ReadWaveform(Agilent546XXTimeOutEnum.Agilent546XXTimeOutLonger, _
-                dataArray, xIncrementUnused, preambleData)
+                dataArray, xIncrementUnused, xOrigin)
         End With
 
         Console.WriteLine("Data points read: {0}", dataArray.GetLength(0))
